@@ -321,7 +321,6 @@ Partial Public Class ClassGame
 
             If Not Empty Then
                 If wStatus = ClassCard.State.Opened Then
-                    Dim g As System.Drawing.Graphics = Graphics.FromImage(wIcon)
                     Me.imAttr = New Drawing.Imaging.ImageAttributes
                     ' The top-left pixel of wIcon is made transparent, and that same key is
                     ' applied to all four images drawn below.
@@ -331,7 +330,6 @@ Partial Public Class ClassGame
                     wGraphics.DrawImage(wPic, New Rectangle(x + 1, y + 2, 10, 10), 0, 0, 10, 10, GraphicsUnit.Pixel, imAttr)
                     wGraphics.DrawImage(wPic_r, New Rectangle(x + 14, y + 23, 10, 10), 0, 0, 10, 10, GraphicsUnit.Pixel, imAttr)
                 Else ' this is spare card till i draw it
-                    Dim g As System.Drawing.Graphics = Graphics.FromImage(wIcon)
                     Me.imAttr = New Drawing.Imaging.ImageAttributes
                     Me.imAttr.SetColorKey(wIcon.GetPixel(0, 0), wIcon.GetPixel(0, 0))
                     ' A face-down card shows the first 21x31 pixels of the icon over its face.
@@ -393,7 +391,6 @@ Partial Public Class ClassGame
             wGraphics.DrawPolygon(wPen, FillCard)
 
             If wStatus = ClassCard.State.Opened Then
-                Dim g As System.Drawing.Graphics = Graphics.FromImage(wIcon)
                 Me.imAttr = New Drawing.Imaging.ImageAttributes
                 Me.imAttr.SetColorKey(wIcon.GetPixel(0, 0), wIcon.GetPixel(0, 0))
                 wGraphics.DrawImage(wIcon, New Rectangle(x + 6, y + 9, 10, 10), 0, 0, 10, 10, GraphicsUnit.Pixel, imAttr)

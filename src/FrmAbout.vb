@@ -18,6 +18,7 @@ Partial Public Class FrmAbout
     End Sub
 
     Private Sub FrmAbout_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        MyBar.Text = General.regInfoStr
 
     End Sub
 

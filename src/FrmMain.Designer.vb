@@ -87,6 +87,7 @@ Partial Class FrmMain
         'FrmMain
         '
         Me.BackColor = System.Drawing.Color.Green
+        Me.ClientSize = New System.Drawing.Size(240, 268)
         Me.Controls.Add(Me.LblTime)
         Me.Menu = Me.MainMenu1
         Me.Text = "Spanish Castles"

@@ -117,6 +117,9 @@ Public Class FrmMain
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
+        ' The trial is checked here, before the form loads and reads PermitWork.
+        Inserting_iDate()
+        ProverkaPrav()
     End Sub
 
     Private Sub FrmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -124,8 +127,8 @@ Public Class FrmMain
         ' for it. PermitWork has to be set before the form loads.
         If Not General.PermitWork Then Exit Sub
 
-        ' CodeBase points at the executable, so scores.txt lives in the program folder.
-        General.MyPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly.GetName.CodeBase)
+        ' Location is the executable's file path, so scores.txt lives in the program folder.
+        General.MyPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly.Location)
         ' Makes sure the key exists before it is read here or written from the Sound menu.
         CreateNewKey(HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SC")
         ' Sound is on only when the stored value equals 1; any other number turns it off.
@@ -147,7 +150,7 @@ Public Class FrmMain
             Dim snd As New ClassSound(Assembly.GetExecutingAssembly.GetManifestResourceStream("spanishcastles.start.wav"))
             snd.Play()
         End If
-        Game = New ClassGame(Me.Width, Me.Height, 0, 0)
+        Game = New ClassGame(Me.ClientSize.Width, Me.ClientSize.Height, 0, 0)
         Dim ss As ClassSuit
         ' Each suit gets ranks 1 to 13. Suits with Coloris 1 use the black images and all others
         ' use the red ones, so suits of the same colour share one image set.
@@ -330,8 +333,8 @@ Public Class FrmMain
     End Sub
 
     Public Declare Function CreateProcess Lib "CoreDll.dll" ( _
-    ByRef imageName As String, _
-    ByRef cmdLine As String, _
+    <MarshalAs(UnmanagedType.VBByRefStr)> ByRef imageName As String, _
+    <MarshalAs(UnmanagedType.VBByRefStr)> ByRef cmdLine As String, _
     ByVal lpProcessAttributes As IntPtr, ByVal lpThreadAttributes As IntPtr, _
     ByVal boolInheritHandles As Int32, ByVal dwCreationFlags As Int32, _
     ByVal lpEnvironment As IntPtr, ByVal lpszCurrentDir As IntPtr, _
@@ -373,6 +376,7 @@ Public Class FrmMain
     ''' Field order follows the native PROCESS_INFORMATION layout that the call fills in; reordering
     ''' the fields would misplace the returned values.
     ''' </summary>
+    <StructLayout(LayoutKind.Sequential)> _
     Public Class ProcessInfo
         Public hProcess As IntPtr
         Public hThread As IntPtr

@@ -90,7 +90,8 @@ Module RegistryModule
                 Dim sValue As String = New String(" "c, cch + 10)
                 lrc = RegQueryValueExString(lhKey, szValueName, 0&, lType, sValue, cch)
                 If (lrc = ERROR_NONE) Then
-                    vValue = sValue
+                    ' The value ends at its terminating null; the padding after it is dropped.
+                    vValue = sValue.Split(vbNullChar)(0)
                 Else
                     vValue = ""
                 End If
