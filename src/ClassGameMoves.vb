@@ -33,7 +33,7 @@ Partial Public Class ClassGame
                 If c.Grade <> 1 Then Return False
             Else
                 wTop = wDst.Cards.Item(wDst.Cards.Count)
-                If Not wTop.Suit Is c.Suit Or c.Grade <> wTop.Grade + 1 Then Return False
+                If Not (wTop.Suit Is c.Suit) Or c.Grade <> wTop.Grade + 1 Then Return False
             End If
         ElseIf wDst.Cards.Count > 0 Then
             ' A pile takes a card one grade below its face-up top card, of the other colour.
@@ -61,25 +61,29 @@ Partial Public Class ClassGame
         Dim wCard As ClassCard
         Dim wPen As Pen
         Dim I As Integer
-        Dim wGraphics As System.Drawing.Graphics = Graphics.FromImage(_RectAll)
+        Try
+            Dim wGraphics As System.Drawing.Graphics = Graphics.FromImage(_RectAll)
 
-        wGraphics.FillRectangle(New SolidBrush(Color.Green), New Rectangle(0, 0, Width, Height))
-        wGraphics.Dispose()
-        For Each wDepot In Depots
-            If wDepot.Cards.Count = 0 Then
-                Me.PaintCard(New SolidBrush(Color.Green), New Pen(Color.Silver), wDepot.LeftTop, wDepot.Height, wDepot.Width, Nothing, Nothing, "", New SolidBrush(Color.Green), ClassCard.State.Closed, True, Nothing, Nothing)
-            End If
-            I = 0
-            For Each wCard In wDepot.Cards
-                If wCard.Status = ClassCard.State.Opened Then
-                    wPen = OpenedPen
-                Else
-                    wPen = ClosedPen
+            wGraphics.FillRectangle(New SolidBrush(Color.Green), New Rectangle(0, 0, Width, Height))
+            wGraphics.Dispose()
+            For Each wDepot In Depots
+                If wDepot.Cards.Count = 0 Then
+                    Me.PaintCard(New SolidBrush(Color.Green), New Pen(Color.Silver), wDepot.LeftTop, wDepot.Height, wDepot.Width, Nothing, Nothing, "", New SolidBrush(Color.Green), ClassCard.State.Closed, True, Nothing, Nothing)
                 End If
-                Me.PaintCard(New SolidBrush(Color.White), wPen, New Point(wDepot.LeftTop.X + I, wDepot.LeftTop.Y + I), wDepot.Height, wDepot.Width, wCard.Suit.Icon, wCard.Suit.Icon_r, wCard.Name, New SolidBrush(wCard.Suit.Color), wCard.Status, False, wCard.Pic, wCard.Pic_r)
-                I += 1
+                I = 0
+                For Each wCard In wDepot.Cards
+                    If wCard.Status = ClassCard.State.Opened Then
+                        wPen = OpenedPen
+                    Else
+                        wPen = ClosedPen
+                    End If
+                    Me.PaintCard(New SolidBrush(Color.White), wPen, New Point(wDepot.LeftTop.X + I, wDepot.LeftTop.Y + I), wDepot.Height, wDepot.Width, wCard.Suit.Icon, wCard.Suit.Icon_r, wCard.Name, New SolidBrush(wCard.Suit.Color), wCard.Status, False, wCard.Pic, wCard.Pic_r)
+                    I += 1
+                Next
             Next
-        Next
+        Catch ex As Exception
+            MessageBox.Show("RedrawDepots - " & ex.Message)
+        End Try
     End Sub
 
 End Class
