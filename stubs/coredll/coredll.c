@@ -37,6 +37,18 @@ static const char *registry_file(void)
 	return (f && *f) ? f : "registry.txt";
 }
 
+/* Adds an entry with an empty value text; returns the moved array. */
+static Entry *append(Entry *entries, int *count, const char *key, const char *name)
+{
+	Entry *e;
+	entries = realloc(entries, (*count + 1) * sizeof(Entry));
+	e = &entries[(*count)++];
+	memset(e, 0, sizeof *e);
+	snprintf(e->key, LINE_MAX_LEN, "%.1023s", key);
+	snprintf(e->name, LINE_MAX_LEN, "%.1023s", name);
+	return entries;
+}
+
 /* Reads the whole registry; the caller frees the entries. */
 static Entry *load(int *count)
 {
@@ -51,17 +63,14 @@ static Entry *load(int *count)
 		line[strcspn(line, "\r\n")] = 0;
 		if (!*line)
 			continue;
-		entries = realloc(entries, (*count + 1) * sizeof(Entry));
-		Entry *e = &entries[(*count)++];
 		name = strchr(line, '\t');
 		data = name ? strchr(name + 1, '\t') : NULL;
 		if (name)
 			*name++ = 0;
 		if (data)
 			*data++ = 0;
-		snprintf(e->key, LINE_MAX_LEN, "%.1023s", line);
-		snprintf(e->name, LINE_MAX_LEN, "%.1023s", name ? name : "");
-		snprintf(e->data, LINE_MAX_LEN, "%.1023s", data ? data : "");
+		entries = append(entries, count, line, name ? name : "");
+		snprintf(entries[*count - 1].data, LINE_MAX_LEN, "%.1023s", data ? data : "");
 	}
 	fclose(fp);
 	return entries;
@@ -161,11 +170,8 @@ int RegCreateKeyExW(int hkey, const char *lpSubKey, int Reserved, int lpClass, i
 		char *next = strchr(sep + 1, '\\');
 		if (next)
 			*next = 0;
-		if (find(entries, count, path, "") < 0) {
-			entries = realloc(entries, (count + 1) * sizeof(Entry));
-			memset(&entries[count], 0, sizeof(Entry));
-			snprintf(entries[count++].key, LINE_MAX_LEN, "%s", path);
-		}
+		if (find(entries, count, path, "") < 0)
+			entries = append(entries, &count, path, "");
 		if (next)
 			*next = '\\';
 	}
@@ -197,10 +203,8 @@ int RegSetValueExW(int hkey, const char *lpValueName, int Reserved, int dwType, 
 	entries = load(&count);
 	i = find(entries, count, path, lpValueName);
 	if (i < 0) {
-		entries = realloc(entries, (count + 1) * sizeof(Entry));
-		i = count++;
-		snprintf(entries[i].key, LINE_MAX_LEN, "%s", path);
-		snprintf(entries[i].name, LINE_MAX_LEN, "%s", lpValueName);
+		entries = append(entries, &count, path, lpValueName);
+		i = count - 1;
 	}
 	snprintf(entries[i].data, LINE_MAX_LEN, "%s", lpData);
 	saved = save(entries, count);
