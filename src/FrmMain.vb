@@ -192,6 +192,7 @@ Public Class FrmMain
     End Sub
 
     Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem2.Click
+        If Not General.PermitWork Then Exit Sub
         BeginGame()
     End Sub
 

@@ -23,7 +23,7 @@ Public Class HelpTests
             If text.Contains("Closes the game.") Then Exit For
             Threading.Thread.Sleep(100)
         Next
-        StringAssert.StartsWith("Spanish Castles" & vbLf & "Goal" & vbLf, text)
+        StringAssert.StartsWith("Card solitaire" & vbLf & "Goal" & vbLf, text)
         StringAssert.Contains("Tools, Help" & vbLf & "Shows this page.", text)
         StringAssert.DoesNotContain("<", text)
     End Sub

@@ -13,7 +13,7 @@ Public Class TrialTests
     End Sub
 
     ''' <summary>
-    ''' The check that FrmMain.ProverkaPrav makes, for starts that would end at its expiry box.
+    ''' The check that FrmMain.ProverkaPrav makes, without its expiry box.
     ''' </summary>
     Private Shared Function Check() As Integer
         Return New Prover("SOFTWARE\SysUtils\Param", "Vid", "SOFTWARE\Mvnta\tools", "show", 2, "ControlPanel\caution", "NT").TsiCupleno
@@ -32,9 +32,17 @@ Public Class TrialTests
     End Sub
 
     <Test>
-    Public Sub StartDatePastTheTrialIsRefused()
+    Public Sub StartPastTheTrialIsRefusedAndGameNewDealsNothing()
         StoreTrialStart(Today.AddDays(-3))
-        Assert.AreEqual(3, Check())
+        Dim f As FrmMain = Nothing
+        Dim boxes As List(Of Form) = AnsweringBoxes(Sub() f = New FrmMain, "", "OK")
+        Using f
+            Assert.IsFalse(General.PermitWork)
+            Assert.AreEqual("Trial period expired", CType(boxes(1), FrmAbout).MyBar.Text)
+            f.Show()
+            f.MenuItem2.PerformClick()
+            Assert.IsNull(GameOf(f))
+        End Using
     End Sub
 
     <Test>
