@@ -337,9 +337,10 @@ Partial Public Class ClassGame
                 End If
 
             End If
-            wGraphics.Dispose()
         Catch ex As Exception
             MessageBox.Show("PaintCard - " & ex.Message)
+        Finally
+            wGraphics.Dispose()
         End Try
 
     End Sub
@@ -397,9 +398,10 @@ Partial Public Class ClassGame
                 ' Tahoma 7 is drawn at the top-left corner of the 20x27 small card.
                 wGraphics.DrawString(wName, New Font("Tahoma", 7, FontStyle.Regular), wForeBrush, x + 3, y)
             End If
-            wGraphics.Dispose()
         Catch ex As Exception
             MessageBox.Show("PaintSmallCard - " & ex.Message)
+        Finally
+            wGraphics.Dispose()
         End Try
     End Sub
 

@@ -200,6 +200,7 @@ Public Class FrmMain
         If Game Is Nothing Then Exit Sub
         Dim g As Graphics = Me.CreateGraphics
         Game.Refresh(g)
+        g.Dispose()
 
     End Sub
 
@@ -208,7 +209,9 @@ Public Class FrmMain
         If Game Is Nothing Then Exit Sub
 
         Game.ChangingStatus(e.X, e.Y, Now)
-        Game.Refresh(Me.CreateGraphics)
+        Dim g As Graphics = Me.CreateGraphics
+        Game.Refresh(g)
+        g.Dispose()
     End Sub
 
     Private Sub TimerStart()
@@ -361,7 +364,7 @@ Public Class FrmMain
         End If
 
         ret = CreateProcess(ExeName, CmdLine, IntPtr.Zero, IntPtr.Zero, IsInheritHandles, 0, IntPtr.Zero, IntPtr.Zero, si, pi)
-        Return True
+        Return ret <> 0
 
     End Function
 
@@ -370,7 +373,10 @@ Public Class FrmMain
         Dim execFile As String = "peghelp.exe"
         ' The help file path and its anchor are passed as the command line to peghelp.exe.
         Dim execCmd As String = "\Windows\sc.htm#Main_Contents"
-        CreateProcess(execFile, execCmd, pi)
+        If CreateProcess(execFile, execCmd, pi) Then
+            CloseHandle(pi.hThread)
+            CloseHandle(pi.hProcess)
+        End If
 
     End Sub
     ''' <summary>

@@ -195,7 +195,7 @@ Module RegistryModule
                             ByVal Reserved As Integer, _
                             ByVal dwType As Integer, _
                             ByRef lpValue As Integer, _
-                            ByRef cbData As Integer) As Integer
+                            ByVal cbData As Integer) As Integer
 
     ''' <summary>
     ''' lpData is ByVal Integer so 0 can be passed as a null pointer for the size-only query.
@@ -223,9 +223,9 @@ Module RegistryModule
                                 ByVal hkey As Integer, _
                                 <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpValueName As String, _
                                 ByVal lpReserved As Integer, _
-                                ByVal lpType As Integer, _
-                                ByVal lpData As Integer, _
-                                ByVal lpcbData As Integer) As Integer
+                                ByRef lpType As Integer, _
+                                ByRef lpData As Integer, _
+                                ByRef lpcbData As Integer) As Integer
 
     ''' <summary>
     ''' Every handle from RegOpenKeyEx or RegCreateKeyEx must be closed here; each public routine

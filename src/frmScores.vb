@@ -23,7 +23,7 @@ Public Class FrmScores
     Private Sub PopulateScores()
         Dim va As StreamReader = File.OpenText(MyPath & "\scores.txt")
         Dim i As Integer
-        Dim lines() As String
+        Dim lines(-1) As String
         Dim eLine As ListViewItem
         Dim b As String
         Dim s As String
@@ -51,7 +51,7 @@ Public Class FrmScores
         ' No is the default button, so a stray tap keeps the scores.
         If MessageBox.Show("Are you sure you want to clear scores?", "Spanish Castles", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
             File.Delete(MyPath & "\scores.txt")
-            LvScores.Clear()
+            LvScores.Items.Clear()
         End If
 
 

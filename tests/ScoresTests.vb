@@ -43,6 +43,15 @@ Public Class ScoresTests
     End Sub
 
     <Test>
+    Public Sub EmptyScoresFileListsNothing()
+        File.WriteAllText(General.MyPath & "\scores.txt", "")
+        Using scores As New FrmScores
+            scores.Show()
+            Assert.AreEqual(0, scores.LvScores.Items.Count)
+        End Using
+    End Sub
+
+    <Test>
     Public Sub ClearScoresKeepsThemOnNoAndDeletesThemOnYes()
         File.WriteAllLines(General.MyPath & "\scores.txt", New String() {"42:Ann"})
         Using scores As New FrmScores

@@ -89,6 +89,18 @@ Public Class TrialTests
     End Sub
 
     <Test>
+    Public Sub SoundStoredAsADwordIsLoadedByTheStart()
+        StoreTrialStart(Today)
+        CreateNewKey(HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SC")
+        SetKeyValue(HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SC", "Sound", "1", REG_DWORD)
+        Assert.AreEqual("1", QueryValue(HKEY_LOCAL_MACHINE, "Software\EVRAFEN\SC", "Sound"))
+        Using f As New FrmMain
+            f.Show()
+            Assert.IsTrue(f.MnSound.Checked)
+        End Using
+    End Sub
+
+    <Test>
     Public Sub AboutMenuShowsTheTrialState()
         StoreTrialStart(Today)
         Using f As New FrmMain

@@ -1,11 +1,13 @@
 /*
  * Stand-in for Windows CE's coredll, the host library that this machine lacks. It holds only the
- * calls that the program makes: the registry calls of RegistryModule and FrmMain.CreateProcess.
+ * calls that the program makes: the registry calls of RegistryModule and FrmMain's CreateProcess
+ * and CloseHandle.
  * Built as libCoredll.so and libCoreDll.so, the names Mono looks for for "Coredll" and "CoreDll.dll".
  *
  * Registry: keys and values live in a text file that lasts between runs, the file that the
  * environment variable COREDLL_REGISTRY names, else registry.txt in the current folder. A line is
- * either a key's path alone, or a key's path, a tab, a value's name, a tab and its text (REG_SZ).
+ * either a key's path alone, or a key's path, a tab, a value's name, a tab and its text (REG_SZ);
+ * a REG_DWORD value's line holds its number in decimal, then a tab and REG_DWORD.
  * The Declares pass their strings under the ANSI charset, so names and data arrive as char*.
  */
 #include <stdio.h>
@@ -13,12 +15,16 @@
 #include <string.h>
 #include <strings.h>
 #include <unistd.h>
+#include <stdint.h>
+#include <sys/wait.h>
 
 #define ERROR_SUCCESS 0
 #define ERROR_FILE_NOT_FOUND 2
 #define ERROR_INVALID_HANDLE 6
 #define ERROR_INVALID_PARAMETER 87
+#define ERROR_MORE_DATA 234
 #define REG_SZ 1
+#define REG_DWORD 4
 #define MAX_KEYS 64
 #define LINE_MAX_LEN 1024
 #define FILE_LINE_LEN (3 * LINE_MAX_LEN + 3)
@@ -27,6 +33,7 @@ typedef struct {
 	char key[LINE_MAX_LEN];
 	char name[LINE_MAX_LEN]; /* empty for a key's own line */
 	char data[LINE_MAX_LEN];
+	int type; /* REG_SZ or REG_DWORD */
 } Entry;
 
 static char *open_keys[MAX_KEYS]; /* handle h is open_keys[h - 1] */
@@ -46,6 +53,7 @@ static Entry *append(Entry *entries, int *count, const char *key, const char *na
 	memset(e, 0, sizeof *e);
 	snprintf(e->key, LINE_MAX_LEN, "%.1023s", key);
 	snprintf(e->name, LINE_MAX_LEN, "%.1023s", name);
+	e->type = REG_SZ;
 	return entries;
 }
 
@@ -59,18 +67,23 @@ static Entry *load(int *count)
 	if (!fp)
 		return NULL;
 	while (fgets(line, sizeof line, fp)) {
-		char *name, *data;
+		char *name, *data, *type;
 		line[strcspn(line, "\r\n")] = 0;
 		if (!*line)
 			continue;
 		name = strchr(line, '\t');
 		data = name ? strchr(name + 1, '\t') : NULL;
+		type = data ? strchr(data + 1, '\t') : NULL;
 		if (name)
 			*name++ = 0;
 		if (data)
 			*data++ = 0;
+		if (type)
+			*type++ = 0;
 		entries = append(entries, count, line, name ? name : "");
 		snprintf(entries[*count - 1].data, LINE_MAX_LEN, "%.1023s", data ? data : "");
+		if (type && !strcmp(type, "REG_DWORD"))
+			entries[*count - 1].type = REG_DWORD;
 	}
 	fclose(fp);
 	return entries;
@@ -83,7 +96,9 @@ static int save(Entry *entries, int count)
 	if (!fp)
 		return 0;
 	for (i = 0; i < count; i++) {
-		if (*entries[i].name)
+		if (*entries[i].name && entries[i].type == REG_DWORD)
+			fprintf(fp, "%s\t%s\t%s\tREG_DWORD\n", entries[i].key, entries[i].name, entries[i].data);
+		else if (*entries[i].name)
 			fprintf(fp, "%s\t%s\t%s\n", entries[i].key, entries[i].name, entries[i].data);
 		else
 			fprintf(fp, "%s\n", entries[i].key);
@@ -191,6 +206,8 @@ int RegCloseKey(int hkey)
 	return ERROR_SUCCESS;
 }
 
+/* A REG_SZ value is the string at lpData; a REG_DWORD value is the 4 bytes at lpData, and cbData
+ * must be 4. */
 int RegSetValueExW(int hkey, const char *lpValueName, int Reserved, int dwType, const char *lpData, int cbData)
 {
 	const char *path = key_path(hkey);
@@ -198,7 +215,7 @@ int RegSetValueExW(int hkey, const char *lpValueName, int Reserved, int dwType, 
 	Entry *entries;
 	if (!path)
 		return ERROR_INVALID_HANDLE;
-	if (dwType != REG_SZ || !lpData)
+	if ((dwType != REG_SZ && (dwType != REG_DWORD || cbData != 4)) || !lpData)
 		return ERROR_INVALID_PARAMETER;
 	entries = load(&count);
 	i = find(entries, count, path, lpValueName);
@@ -206,7 +223,11 @@ int RegSetValueExW(int hkey, const char *lpValueName, int Reserved, int dwType, 
 		entries = append(entries, &count, path, lpValueName);
 		i = count - 1;
 	}
-	snprintf(entries[i].data, LINE_MAX_LEN, "%s", lpData);
+	if (dwType == REG_DWORD)
+		snprintf(entries[i].data, LINE_MAX_LEN, "%d", *(const int *)lpData);
+	else
+		snprintf(entries[i].data, LINE_MAX_LEN, "%s", lpData);
+	entries[i].type = dwType;
 	saved = save(entries, count);
 	free(entries);
 	return saved ? ERROR_SUCCESS : ERROR_INVALID_PARAMETER;
@@ -215,11 +236,12 @@ int RegSetValueExW(int hkey, const char *lpValueName, int Reserved, int dwType, 
 /*
  * With a null lpData, gives the type and the size in bytes of the wide string with its null, as
  * the real call does. With a buffer, copies the string and its null, at most *lpcbData bytes.
+ * A REG_DWORD value is 4 bytes, and a buffer smaller than that gets ERROR_MORE_DATA.
  */
 int RegQueryValueExW(int hkey, const char *lpValueName, int lpReserved, int *lpType, char *lpData, int *lpcbData)
 {
 	const char *path = key_path(hkey);
-	int count, i, size;
+	int count, i, size, value, rc = ERROR_SUCCESS;
 	Entry *entries;
 	if (!path)
 		return ERROR_INVALID_HANDLE;
@@ -233,8 +255,16 @@ int RegQueryValueExW(int hkey, const char *lpValueName, int lpReserved, int *lpT
 	}
 	size = (int)strlen(entries[i].data) + 1;
 	if (lpType)
-		*lpType = REG_SZ;
-	if (lpData && lpcbData) {
+		*lpType = entries[i].type;
+	if (entries[i].type == REG_DWORD) {
+		value = atoi(entries[i].data);
+		if (lpData && lpcbData && *lpcbData < 4)
+			rc = ERROR_MORE_DATA;
+		else if (lpData && lpcbData)
+			memcpy(lpData, &value, 4);
+		if (lpcbData)
+			*lpcbData = 4;
+	} else if (lpData && lpcbData) {
 		if (size > *lpcbData)
 			size = *lpcbData;
 		memcpy(lpData, entries[i].data, size);
@@ -243,7 +273,7 @@ int RegQueryValueExW(int hkey, const char *lpValueName, int lpReserved, int *lpT
 		*lpcbData = size * 2;
 	}
 	free(entries);
-	return ERROR_SUCCESS;
+	return rc;
 }
 
 /* PROCESS_INFORMATION, laid out as FrmMain.ProcessInfo. */
@@ -287,6 +317,16 @@ int CreateProcess(const char *imageName, const char *cmdLine, void *lpProcessAtt
 	if (pi) {
 		memset(pi, 0, sizeof *pi);
 		pi->dwProcessId = (int)pid;
+		pi->hProcess = pi->hThread = (void *)(intptr_t)pid;
 	}
+	return 1;
+}
+
+/* Closes a handle that CreateProcess gave; the child is collected here if it has ended. */
+int CloseHandle(void *h)
+{
+	if (!h)
+		return 0;
+	waitpid((pid_t)(intptr_t)h, NULL, WNOHANG);
 	return 1;
 }
