@@ -96,10 +96,9 @@ static int save(Entry *entries, int count)
 	if (!fp)
 		return 0;
 	for (i = 0; i < count; i++) {
-		if (*entries[i].name && entries[i].type == REG_DWORD)
-			fprintf(fp, "%s\t%s\t%s\tREG_DWORD\n", entries[i].key, entries[i].name, entries[i].data);
-		else if (*entries[i].name)
-			fprintf(fp, "%s\t%s\t%s\n", entries[i].key, entries[i].name, entries[i].data);
+		if (*entries[i].name)
+			fprintf(fp, "%s\t%s\t%s%s\n", entries[i].key, entries[i].name, entries[i].data,
+				entries[i].type == REG_DWORD ? "\tREG_DWORD" : "");
 		else
 			fprintf(fp, "%s\n", entries[i].key);
 	}
