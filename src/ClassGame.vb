@@ -419,7 +419,6 @@ Partial Public Class ClassGame
         Dim wDepot As ClassDepot
         Dim wPen As Pen
         Dim pos As Integer 'position
-        Dim wAreaDepot As Rectangle
         Dim I As Integer
         Dim indSrcPos As Integer = -1 'Index of the recent Active Depot
         Dim x As Integer
@@ -648,8 +647,7 @@ Partial Public Class ClassGame
                 i += 1
                 ' The hit box grows by one pixel per card to cover the diagonal offset of a stack,
                 ' e.g. a 4-card pile answers over 29x39 instead of 25x35.
-                Dim tmp As Rectangle = New Rectangle(wDepot.LeftTop.X, wDepot.LeftTop.Y, wDepot.Width + wDepot.Cards.Count, wDepot.Height + wDepot.Cards.Count)
-                wArea = tmp
+                wArea = New Rectangle(wDepot.LeftTop.X, wDepot.LeftTop.Y, wDepot.Width + wDepot.Cards.Count, wDepot.Height + wDepot.Cards.Count)
                 Select Case True
                     Case wArea.Contains(xPoint, yPoint)
                         ' Returns the 1-based depot number, the same numbering used by
