@@ -223,8 +223,7 @@ Public Class FrmMain
     ''' AppendText creates scores.txt beside the executable if it is missing.
     ''' </summary>
     Private Sub WriteScore()
-        Dim s As String = "Please, enter your name."
-        Dim nam As String = InputBox(s, Title:="Spanish Castles")
+        Dim nam As String = InputBox("Please, enter your name.", Title:="Spanish Castles")
         Dim sw As StreamWriter
         sw = File.AppendText(General.MyPath + "\scores.txt")
         sw.WriteLine(General.GameTime & ":" & nam)
@@ -245,7 +244,7 @@ Public Class FrmMain
             Exit Sub
         End If
         General.GameTime += 1
-        LblTime.Text = "Time: " & CType(General.GameTime, String)
+        LblTime.Text = "Time: " & General.GameTime
     End Sub
 
     ''' <summary>
@@ -352,7 +351,6 @@ Public Class FrmMain
     Public Declare Function CloseHandle Lib "CoreDll.dll" (ByVal Handle As IntPtr) As Int32
 
     Public Shared Function CreateProcess(ByVal ExeName As String, ByVal CmdLine As String, ByVal pi As ProcessInfo) As Boolean
-        Dim NullValue As Int32 = -1
         Dim ret As Int32
         Const si_Length As Integer = 128
         ' VB array bounds are inclusive, so this buffer holds 129 bytes.
