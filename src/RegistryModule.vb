@@ -41,7 +41,6 @@ Module RegistryModule
     ' * This funciton does the general setting of a key's value in the given
     ' * section of the registry to the value as given by the passed-in parameters.
     Private Function SetValueEx(ByVal hkey As Integer, ByVal sValueName As String, ByVal lType As Integer, ByVal vValue As String) As Integer
-        Dim lValue As Integer
         Dim RetVal As Integer
         Dim strToValue As String
         Dim lTempLong As Integer
@@ -58,8 +57,7 @@ Module RegistryModule
                          RegSetValueExString(hkey, sValueName, 0&, lType, strToValue, Len(strToValue) * 2)
             Case REG_DWORD
                 ' Non-numeric text throws here instead of writing a value.
-                lValue = CStr(vValue)
-                lTempLong = CLng(lValue)
+                lTempLong = CLng(vValue)
                 ' A DWORD is always 4 bytes.
                 lTempLongSize = 4
 
